@@ -1,0 +1,8 @@
+Namespace ASP
+
+    Public Class global_asax
+        Inherits System.Web.HttpApplication
+
+    End Class
+
+End Namespace
