@@ -179,7 +179,7 @@ Public Class NS_InfusionTransfusionSummaryPrint
             StrHTML = StrHTML & "<tbody><tr>"
             StrHTML = StrHTML & "<td width='8%'>"
             StrHTML = StrHTML & "<img alt=''  src='../img/HospitalLogo.png'  width='74' height='87' data-logo='[DEMO HOSPITAL]'></td>"
-            StrHTML = StrHTML & "<td  style=' width='92%'>"
+            StrHTML = StrHTML & "<td  style='width:92%'>"
             StrHTML = StrHTML & " <h1 style='font-size:20px;'> " & Server.HtmlEncode(hospitalName) & "</h1> "
 
             StrHTML = StrHTML & " <span style='font-size:14px;'>" & StrHospitalAddress & "</span></td>"
@@ -253,7 +253,7 @@ Public Class NS_InfusionTransfusionSummaryPrint
                 End If
                 StrHTML = StrHTML & "<td bgcolor='#F5F5F5'>Admit Date</td>"
                 If Not IsDBNull(dtPatInfo.Rows(0).Item("AdmitDate")) Then
-                    StrHTML = StrHTML & "<td><strong>" & objGenFunction.GetDateString(CDate(dtPatInfo.Rows(0).Item("AdmitDate")), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                    StrHTML = StrHTML & "<td><strong>" & objGenFunction.GetDateString(CDate(dtPatInfo.Rows(0).Item("AdmitDate")), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                 Else
                     StrHTML = StrHTML & "<td><strong></strong></td>"
                 End If

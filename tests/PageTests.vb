@@ -34,7 +34,7 @@ Public Class PageTests
         Assert.Contains("<strong>T-PT1</strong>", Html)
         Assert.Contains("<strong> F/30 Years, 0 Months, 0 Days</strong>", Html)
         Assert.Contains("<strong>Mary O&#39;brien &lt;Test&gt;</strong>", Html)
-        Assert.Contains("<strong>20/11/2026 09:5:00 AM</strong>", Html)
+        Assert.Contains("<strong>20/11/2026 09:05:00 AM</strong>", Html)
         Assert.Contains("<strong>North Side ,Demo City </strong>", Html)
         Assert.Contains("<strong>C-7</strong>", Html)
         Assert.Contains(">20/11/2026</td><td  style='padding-left: 5px;'>Normal Saline 500ml</td><td style='padding-left: 5px;' >Dr.Rao &amp; Co</td><td style='padding-left: 5px;' >09:15</td><td style='padding-left: 5px;' >11:45</td><td style='padding-left: 5px;' >Nurse Bea</td>", Html)
