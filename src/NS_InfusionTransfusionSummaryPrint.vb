@@ -117,8 +117,6 @@ Public Class NS_InfusionTransfusionSummaryPrint
             Dim StrHTML As String = ""
             Dim objGenFunction As New GenFunction
 
-            Dim PTNO As String = ""
-
             Dim StrHospitalAddress As String = ""
             Dim hospitalName As String = ""
 
@@ -128,7 +126,6 @@ Public Class NS_InfusionTransfusionSummaryPrint
             Dim objHospitalBLL As New HospitalBLL
             Dim dtAdmissonsNew As New DataTable
 
-            Dim DtPatient As New DataTable
             Dim dtPatInfo As New DataTable
 
             dtAdmissonsNew = objHospitalBLL.RetrieveAsDt()
@@ -240,7 +237,6 @@ Public Class NS_InfusionTransfusionSummaryPrint
                 StrHTML = StrHTML & " <tr>"
                 StrHTML = StrHTML & "<td bgcolor='#F5F5F5' class='style1'>Address</td>"
                 dtAdmissonsNew = objPatientBLL.GetInPatientInfo(If(Request("IpNo") Is Nothing, dtAdmittedPatientDt.Rows(0).Item("IP_NO").ToString, Request.QueryString("IpNo").ToString))
-                Dim Address As String = ""
                 If dtAdmissonsNew.Rows.Count > 0 Then
                     If Not IsDBNull(dtAdmissonsNew.Rows(0).Item("address1")) Then
                         StrHTML = StrHTML & " <td><strong>" & Server.HtmlEncode(CStr(dtAdmissonsNew.Rows(0).Item("address1"))) & "</strong></td>"
