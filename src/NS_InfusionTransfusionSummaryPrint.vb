@@ -229,7 +229,7 @@ Public Class NS_InfusionTransfusionSummaryPrint
                 StrHTML = StrHTML & "<td bgcolor='#F5F5F5'>DOB</td>"
 
                 If Not IsDBNull(dtPatInfo.Rows(0).Item("PTD_DOB")) Then
-                    StrHTML = StrHTML & " <td><strong>" & objGenFunction.GetDateString(CDate(dtPatInfo.Rows(0).Item("PTD_DOB").ToString()), "dd/MM/yyyy") & "</strong></td>"
+                    StrHTML = StrHTML & " <td><strong>" & objGenFunction.GetDateString(CDate(dtPatInfo.Rows(0).Item("PTD_DOB")), "dd/MM/yyyy") & "</strong></td>"
                 Else
                     StrHTML = StrHTML & " <td><strong></strong></td>"
                 End If
